@@ -13,8 +13,7 @@ Imports TORTERIO.TORTERIOAcadConn
 
 
 ''' <summary>
-''' Defines only the check's name, description and group. executeFunction is not overridden
-''' here, so running it uses what CBoxBase provides.
+''' Counts all entities in paper space and adds a screenshot and the handle of the first one.
 ''' </summary>
 <System.Serializable()> Public Class AcScriptObjects_PaperSpaceElements
     Inherits TORTERIO.CBox.CBoxBase
@@ -58,6 +57,48 @@ Imports TORTERIO.TORTERIOAcadConn
             initAssembly = True
         Catch exp As System.Exception
             Debug.Print("")
+        End Try
+    End Function
+
+    Public Overrides Function executeFunction(AcadDoc As Document) As Boolean
+        Dim tr As Transaction = Nothing
+        Dim docLock As DocumentLock = Nothing
+
+        Try
+            AcadDoc = Core.Application.DocumentManager.MdiActiveDocument
+            docLock = AcadDoc.LockDocument()
+            tr = AcadDoc.Database.TransactionManager.StartTransaction()
+            Dim PSpc As BlockTableRecord = TORTERIOAcTools.getPaperSpace(tr, AcadDoc.Database, OpenMode.ForRead)
+
+            Dim bmp As Drawing.Bitmap = Nothing
+            Dim strHandle As String = Nothing
+            Dim listElements = CheckBase.GetElements(Of Entity)(tr, PSpc, Nothing, False)
+
+            '...resultate schreiben
+            Dim ds As New DataSet
+            Dim dt As New DataTable("")
+            ds.Tables.Add(dt)
+            dt.Columns.Add("Anzahl", GetType(String))
+            Dim dr As DataRow = dt.NewRow
+            dr("Anzahl") = listElements.Count
+            dt.Rows.Add(dr)
+
+            '...screenshot eines elements
+            If listElements.Count > 0 Then
+                bmp = CheckBase.TakeScreenshot(AcadDoc, listElements(0), Nothing, False)
+                strHandle = Hex(listElements(0).Handle.Value).ToString
+            End If
+
+            WriteDoc.WriteElement(Me, ds, listElements.Count > 0, bmp, strHandle)
+
+            ' Disposing without Commit aborts the transaction. The transaction ends before the
+            ' lock is released.
+            tr.Dispose()
+            docLock.Dispose()
+
+        Catch ex As System.Exception
+            If tr IsNot Nothing Then tr.Dispose()
+            If docLock IsNot Nothing Then docLock.Dispose()
         End Try
     End Function
 End Class
