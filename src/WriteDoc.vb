@@ -91,7 +91,7 @@ Public Class WriteDoc
             b.Val = BorderValues.Single
             b.Size = 4UI
         Next
-        Dim tbl As New Table(New TableProperties(borders))
+        Dim tbl As New Table(New TableProperties(borders), New TableGrid(dt.Columns.Cast(Of DataColumn).Select(Function(c) New GridColumn())))
         Dim header As New TableRow()
         For Each col As DataColumn In dt.Columns
             header.Append(New TableCell(TextParagraph(col.ColumnName, True)))
