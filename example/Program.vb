@@ -11,6 +11,7 @@ Imports TORTERIO.CBox
 Module Program
 
     Sub Main(args As String())
+        Console.OutputEncoding = New Text.UTF8Encoding(False)
         Dim doc As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Open(IO.Path.GetFullPath(args(0)), True)
         Dim plugIn As Reflection.Assembly = GetType(CBoxBase).Assembly
         Dim checks As List(Of CBoxBase) = plugIn.GetTypes().
