@@ -123,12 +123,14 @@ Imports TORTERIO.TORTERIOAcadConn
             ' for write, is left unchanged. The transaction ends before the lock is released.
             tr.Dispose()
             docLock.Dispose()
+            executeFunction = True
 
         Catch ex As System.Exception
-            ' Any exception ends the check with no report entry; only the transaction and lock
-            ' are released.
+            ' Any exception ends the check with no report entry: the transaction and lock are
+            ' released, the error is posted as a message and the check returns False.
             If tr IsNot Nothing Then tr.Dispose()
             If docLock IsNot Nothing Then docLock.Dispose()
+            TORTERIOTools.TORTERIOMessaging.MessageAdd2(ex.Message, Me.AcScriptItemName, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
         End Try
     End Function
 

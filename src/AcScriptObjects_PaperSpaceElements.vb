@@ -95,10 +95,12 @@ Imports TORTERIO.TORTERIOAcadConn
             ' lock is released.
             tr.Dispose()
             docLock.Dispose()
+            executeFunction = True
 
         Catch ex As System.Exception
             If tr IsNot Nothing Then tr.Dispose()
             If docLock IsNot Nothing Then docLock.Dispose()
+            TORTERIOTools.TORTERIOMessaging.MessageAdd2(ex.Message, Me.AcScriptItemName, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
         End Try
     End Function
 End Class

@@ -100,7 +100,8 @@ Imports TORTERIO.TORTERIOAcadConn
             For Each d As MText In listMtexte
                 ' MText.Text is the plain text without format codes, so codes do not break a
                 ' match. If pSearchText is Nothing, ToLower throws and the catch ends the
-                ' check with no report entry. An empty search text matches every text.
+                ' check with no report entry, posts the error and returns False. An empty
+                ' search text matches every text.
                 If d IsNot Nothing AndAlso d.Text.ToLower.Contains(pSearchText.ToLower) Then
                     listMtexteSearchText.Add(d)
                     ' The first match supplies the screenshot and handle. MText is scanned
@@ -116,7 +117,7 @@ Imports TORTERIO.TORTERIOAcadConn
             Dim listTextSearchText As New List(Of DBText)
             For Each d As DBText In listText
                 ' DBText is matched on TextString. A Nothing TextString throws here, and the
-                ' check then ends with no report entry.
+                ' check then ends with no report entry, as above.
                 If d IsNot Nothing AndAlso d.TextString.ToLower.Contains(pSearchText.ToLower) Then
                     listTextSearchText.Add(d)
                     If bmp Is Nothing Then
@@ -147,10 +148,12 @@ Imports TORTERIO.TORTERIOAcadConn
             ' unchanged. The transaction ends before the lock is released.
             tr.Dispose()
             docLock.Dispose()
+            executeFunction = True
 
         Catch ex As System.Exception
             If tr IsNot Nothing Then tr.Dispose()
             If docLock IsNot Nothing Then docLock.Dispose()
+            TORTERIOTools.TORTERIOMessaging.MessageAdd2(ex.Message, Me.AcScriptItemName, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
         End Try
 
 

@@ -82,12 +82,14 @@ Imports TORTERIO.TORTERIOAcadConn
             ' Disposing without Commit aborts the transaction, then the lock is released.
             tr.Dispose()
             docLock.Dispose()
+            executeFunction = True
 
         Catch ex As System.Exception
-            ' An exception, e.g. while collecting splines, ends the check without posting any
-            ' message.
+            ' An exception, e.g. while collecting splines, ends the check without the count; the
+            ' error is posted instead.
             If tr IsNot Nothing Then tr.Dispose()
             If docLock IsNot Nothing Then docLock.Dispose()
+            TORTERIOTools.TORTERIOMessaging.MessageAdd2(ex.Message, Me.AcScriptItemName, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
         End Try
 
     End Function

@@ -213,10 +213,12 @@ Imports TORTERIO.TORTERIOAcadConn
             ' unchanged. The transaction ends before the lock is released.
             tr.Dispose()
             docLock.Dispose()
+            executeFunction = True
         Catch ex As System.Exception
-            ' Any exception ends the check with no report entry.
+            ' Any exception ends the check with no report entry; the error is posted.
             If tr IsNot Nothing Then tr.Dispose()
             If docLock IsNot Nothing Then docLock.Dispose()
+            TORTERIOTools.TORTERIOMessaging.MessageAdd2(ex.Message, Me.AcScriptItemName, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
         End Try
 
 

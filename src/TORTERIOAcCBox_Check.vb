@@ -151,6 +151,7 @@ Public Class AcScriptObjects_BlockCheck
             ' AutoCAD aborts it and nothing read here changes the drawing.
             t.Dispose()
             docLock.Dispose()
+            ret = True
         Catch ex As Exception
             ' Same clean-up as on success. Both objects are null-checked because the failure can
             ' happen before either was created.
@@ -160,6 +161,7 @@ Public Class AcScriptObjects_BlockCheck
             If docLock IsNot Nothing Then
                 docLock.Dispose()
             End If
+            TORTERIOTools.TORTERIOMessaging.MessageAdd2(ex.Message, Me.AcScriptItemName, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
         End Try
         Return ret
     End Function
@@ -262,6 +264,7 @@ Public Class AcScriptObjects_DefaultInfo
 
             t.Dispose()
             docLock.Dispose()
+            ret = True
         Catch ex As Exception
             If t IsNot Nothing Then
                 CType(t, IDisposable).Dispose()
@@ -269,6 +272,7 @@ Public Class AcScriptObjects_DefaultInfo
             If docLock IsNot Nothing Then
                 docLock.Dispose()
             End If
+            TORTERIOTools.TORTERIOMessaging.MessageAdd2(ex.Message, Me.AcScriptItemName, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
         End Try
         Return ret
     End Function
@@ -433,9 +437,14 @@ Public Class AcScriptObjects_CreateReport
             If false1 = True Then
                 ' Runs only after both the template and the report name have passed their checks.
                 WriteDoc.CreateReport(tmpTemplateFilename, tmpReportFilename)
+                tmpRet = True
             End If
         Catch ex As Exception
-
+            If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") = True Then
+                TORTERIOTools.TORTERIOMessaging.MessageAdd2("Report nicht geschrieben (" & ex.Message & "), Funktion abgebrochen.", Nothing, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
+            Else
+                TORTERIOTools.TORTERIOMessaging.MessageAdd2("Report not written (" & ex.Message & "), function cancelled.", Nothing, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
+            End If
         End Try
         Return tmpRet
     End Function
@@ -463,7 +472,7 @@ Public Class AcScriptObjects_CreateReport
                 Else
                     MsgBox("Value for 'Filenname' empty, not allowed.")
                 End If
-            ElseIf value.ToUpper.EndsWith("DOCX") = False Then
+            ElseIf value.ToUpper.EndsWith(".DOCX") = False Then
                 If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") = True Then
                     MsgBox("Wert für 'Filenname' ungültig, Dateityp/-extension muss '.docx' sein.")
                 Else
@@ -644,6 +653,7 @@ Public Class AcScriptObjects_DimensionOverwrite
 
             t.Dispose()
             docLock.Dispose()
+            ret = True
         Catch ex As Exception
             If t IsNot Nothing Then
                 CType(t, IDisposable).Dispose()
@@ -651,6 +661,7 @@ Public Class AcScriptObjects_DimensionOverwrite
             If docLock IsNot Nothing Then
                 docLock.Dispose()
             End If
+            TORTERIOTools.TORTERIOMessaging.MessageAdd2(ex.Message, Me.AcScriptItemName, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
         End Try
         Return ret
     End Function
@@ -756,6 +767,7 @@ Public Class AcScriptObjects_ElementsOnLayer
 
             t.Dispose()
             docLock.Dispose()
+            ret = True
         Catch ex As Exception
             If t IsNot Nothing Then
                 CType(t, IDisposable).Dispose()
@@ -763,6 +775,7 @@ Public Class AcScriptObjects_ElementsOnLayer
             If docLock IsNot Nothing Then
                 docLock.Dispose()
             End If
+            TORTERIOTools.TORTERIOMessaging.MessageAdd2(ex.Message, Me.AcScriptItemName, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
         End Try
         Return ret
     End Function

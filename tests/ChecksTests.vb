@@ -83,6 +83,10 @@ Public Class ChecksTests
         Dim entry = Run(New AcScriptObjects_SearchInText With {.SearchText = "RAUM"})
         Assert.Equal("2", Cell(entry, 0, "Anzahl"))
         Assert.Equal("B", entry.Handle)
+        ' Without a search text the check fails, says so and writes no entry.
+        Assert.False(New AcScriptObjects_SearchInText().executeFunction(Nothing))
+        Assert.StartsWith("Textsuche: ", TORTERIOMessaging.Messages.Single)
+        Assert.Single(WriteDoc.pEntries)
     End Sub
 
     <Fact>

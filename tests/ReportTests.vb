@@ -33,7 +33,7 @@ Public Class ReportTests
     <Theory>
     <InlineData("template missing", "Template Filename not valid")>
     <InlineData("folder missing", "Directory for Report Filename does not exist")>
-    <InlineData("not .docx", "Report Filename not valid")>
+    <InlineData("report name is a folder", "Report not written")>
     Public Sub CreateReport_RefusesAndWritesNothing(fault As String, message As String)
         Dim doc = OpenDxf("LINE|5=A|8=0")
         Dim dir As String = IO.Path.GetDirectoryName(doc.Name)
@@ -45,11 +45,11 @@ Public Class ReportTests
                 IO.File.Delete(template)
             Case "folder missing"
                 check.ReportFileName = IO.Path.Combine(dir, "fehlt", "bericht.docx")
-            Case "not .docx"
-                check.ReportFileName = IO.Path.Combine(dir, "bericht_docx")
+            Case "report name is a folder"
+                IO.Directory.CreateDirectory(check.ReportFileName)
         End Select
         Run(New AcScriptObjects_ElementsOnLayer)
-        check.executeFunction(doc)
+        Assert.False(check.executeFunction(doc))
         Assert.StartsWith(message, TORTERIOMessaging.Messages.Single)
         Assert.Empty(IO.Directory.GetFiles(dir, "*docx*", IO.SearchOption.AllDirectories).Where(Function(f) f <> template))
         Assert.Single(WriteDoc.pEntries)
