@@ -373,9 +373,9 @@ Public Class AcScriptObjects_CreateReport
         Dim tmpRet As Boolean
         Try
             'READ VALIDATE INPUT
-            Dim false1 As Boolean = True
+            Dim tmpInputValid As Boolean = True
             Dim tmpTemplateFilename As String = pTemplateFilename
-            If false1 = True Then
+            If tmpInputValid = True Then
                 ' A path starting with "." is resolved against the application folder, not the
                 ' current directory. Example: "..\OENorm_Vorlage.docx" points to the parent of the
                 ' program folder.
@@ -390,12 +390,12 @@ Public Class AcScriptObjects_CreateReport
                     Else
                         TORTERIOTools.TORTERIOMessaging.MessageAdd2("Template Filename not valid, file does not exist ('" & tmpTemplateFilename & "'), function cancelled.", Nothing, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
                     End If
-                    false1 = False
+                    tmpInputValid = False
                 End If
             End If
 
             Dim tmpReportFilename As String = pFileName 'Datei z.B. C:\Ausgabe.docx
-            If false1 = True Then
+            If tmpInputValid = True Then
                 ' The name must be non-blank and end in ".DOCX" in any case, otherwise nothing is
                 ' written.
                 If tmpReportFilename.Trim.Length > 0 AndAlso tmpReportFilename.ToUpper.EndsWith(".DOCX") = True Then
@@ -421,7 +421,7 @@ Public Class AcScriptObjects_CreateReport
                         Else
                             TORTERIOTools.TORTERIOMessaging.MessageAdd2("Directory for Report Filename does not exist ('" & My.Computer.FileSystem.GetFileInfo(tmpReportFilename).DirectoryName & "'), function cancelled.", Nothing, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
                         End If
-                        false1 = False
+                        tmpInputValid = False
                     End If
                 Else
                     If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") = True Then
@@ -429,12 +429,12 @@ Public Class AcScriptObjects_CreateReport
                     Else
                         TORTERIOTools.TORTERIOMessaging.MessageAdd2("Report Filename not valid ('" & tmpReportFilename & "'), function cancelled.", Nothing, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
                     End If
-                    false1 = False
+                    tmpInputValid = False
                 End If
             End If
 
             'WRITE
-            If false1 = True Then
+            If tmpInputValid = True Then
                 ' Runs only after both the template and the report name have passed their checks.
                 WriteDoc.CreateReport(tmpTemplateFilename, tmpReportFilename)
                 tmpRet = True
@@ -495,16 +495,16 @@ Public Class AcScriptObjects_CreateReport
             Return pTemplateFilename
         End Get
         Set(value As String)
-            Dim tsrError As String = ""
+            Dim tmpTemplateFilename As String = ""
             ' A relative template is checked against the application folder but stored as typed.
             ' It is resolved again each time the report is written.
             If value.StartsWith(".") = True Then
-                tsrError = My.Computer.FileSystem.CombinePath(My.Application.Info.DirectoryPath, value)
-                If My.Computer.FileSystem.FileExists(tsrError) = False Then
+                tmpTemplateFilename = My.Computer.FileSystem.CombinePath(My.Application.Info.DirectoryPath, value)
+                If My.Computer.FileSystem.FileExists(tmpTemplateFilename) = False Then
                     If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") = True Then
-                        MsgBox("Wert für 'Template file' ungültig, Datei existiert nicht '" & tsrError & "'.")
+                        MsgBox("Wert für 'Template file' ungültig, Datei existiert nicht '" & tmpTemplateFilename & "'.")
                     Else
-                        MsgBox("Value for 'Template file' invalid, file does not exist '" & tsrError & "'.")
+                        MsgBox("Value for 'Template file' invalid, file does not exist '" & tmpTemplateFilename & "'.")
                     End If
                 Else
                     pTemplateFilename = value
