@@ -85,7 +85,7 @@ Imports TORTERIO.TORTERIOAcadConn
                     If imageMtext Is Nothing Then
                         imageMtext = CheckBase.TakeScreenshot(AcadDoc, tm, Nothing, False)
                         ' Handle shown in hex, e.g. handle value 255 gives "FF".
-                        handelStringMtext = Hex(tm.Handle.Value).ToString
+                        handelStringMtext = Hex(tm.Handle.Value)
                     End If
                 End If
             Next
@@ -97,7 +97,7 @@ Imports TORTERIO.TORTERIOAcadConn
                     listTextEmpty.Add(tm)
                     If imageMtext Is Nothing Then
                         imageMtext = CheckBase.TakeScreenshot(AcadDoc, tm, Nothing, False)
-                        handelStringMtext = Hex(tm.Handle.Value).ToString
+                        handelStringMtext = Hex(tm.Handle.Value)
                     End If
                 End If
             Next

@@ -102,7 +102,7 @@ Imports TORTERIO.TORTERIOAcadConn
                     ' is set, each later loop exits at its first element.
                     If bmp Is Nothing Then
                         bmp = CheckBase.TakeScreenshot(AcadDoc, ent, Nothing, False)
-                        strHandle = Hex(ent.Handle.Value).ToString
+                        strHandle = Hex(ent.Handle.Value)
                     Else
                         Exit For
                     End If

@@ -86,7 +86,7 @@ Imports TORTERIO.TORTERIOAcadConn
             '...screenshot eines elements
             If listElements.Count > 0 Then
                 bmp = CheckBase.TakeScreenshot(AcadDoc, listElements(0), Nothing, False)
-                strHandle = Hex(listElements(0).Handle.Value).ToString
+                strHandle = Hex(listElements(0).Handle.Value)
             End If
 
             WriteDoc.WriteElement(Me, ds, listElements.Count > 0, bmp, strHandle)

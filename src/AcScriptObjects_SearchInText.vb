@@ -108,7 +108,7 @@ Imports TORTERIO.TORTERIOAcadConn
                     ' before DBText, so an MText match wins.
                     If bmp Is Nothing Then
                         bmp = CheckBase.TakeScreenshot(AcadDoc, d, Nothing, False)
-                        strHandle = Hex(d.Handle.Value).ToString
+                        strHandle = Hex(d.Handle.Value)
                     End If
                 End If
             Next
@@ -122,7 +122,7 @@ Imports TORTERIO.TORTERIOAcadConn
                     listTextSearchText.Add(d)
                     If bmp Is Nothing Then
                         bmp = CheckBase.TakeScreenshot(AcadDoc, d, Nothing, False)
-                        strHandle = Hex(d.Handle.Value).ToString
+                        strHandle = Hex(d.Handle.Value)
                     End If
                 End If
             Next

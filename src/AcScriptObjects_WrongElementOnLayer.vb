@@ -201,7 +201,7 @@ Imports TORTERIO.TORTERIOAcadConn
                 ' Only the first result is captured; the loop exits on the next one.
                 If bmp Is Nothing Then
                     bmp = CheckBase.TakeScreenshot(AcadDoc, ent, Nothing, False)
-                    ' Hex already returns a String, e.g. handle value 4096 gives "1000".
+                    ' The handle as hex text, e.g. handle value 4096 gives "1000".
                     strHandle = Hex(ent.Handle.Value)
                 Else
                     Exit For

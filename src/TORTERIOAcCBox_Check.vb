@@ -143,7 +143,7 @@ Public Class AcScriptObjects_BlockCheck
             overview.Rows.Add(dRow_overview)
 
             ' True when any block or polyline was found. The hatch count does not affect it.
-            Dim writeCmplt As Boolean = If(br.Count > 0 OrElse poly5.Count > 0 OrElse polyungeschl5.Count > 0, True, False)
+            Dim writeCmplt As Boolean = br.Count > 0 OrElse poly5.Count > 0 OrElse polyungeschl5.Count > 0
 
             WriteDoc.WriteElement(Me, oDataSet, writeCmplt, szPic, luhandle)
 
@@ -156,7 +156,7 @@ Public Class AcScriptObjects_BlockCheck
             ' Same clean-up as on success. Both objects are null-checked because the failure can
             ' happen before either was created.
             If t IsNot Nothing Then
-                CType(t, IDisposable).Dispose()
+                t.Dispose()
             End If
             If docLock IsNot Nothing Then
                 docLock.Dispose()
@@ -267,7 +267,7 @@ Public Class AcScriptObjects_DefaultInfo
             ret = True
         Catch ex As Exception
             If t IsNot Nothing Then
-                CType(t, IDisposable).Dispose()
+                t.Dispose()
             End If
             If docLock IsNot Nothing Then
                 docLock.Dispose()
@@ -629,7 +629,7 @@ Public Class AcScriptObjects_DimensionOverwrite
                     ' as hex text, e.g. handle value 675 becomes "2A3".
                     If szPic Is Nothing Then
                         szPic = CheckBase.TakeScreenshot(AcadDoc, d, Nothing, False)
-                        luhandle = Hex(d.Handle.Value).ToString
+                        luhandle = Hex(d.Handle.Value)
                     End If
                 End If
             Next
@@ -648,7 +648,7 @@ Public Class AcScriptObjects_DimensionOverwrite
 
             ' Passed to WriteElement as True only when at least one overwritten dimension was
             ' found.
-            Dim writeCmplt As Boolean = If(did.Count > 0, True, False)
+            Dim writeCmplt As Boolean = did.Count > 0
             WriteDoc.WriteElement(Me, oDataSet, writeCmplt, szPic, luhandle)
 
             t.Dispose()
@@ -656,7 +656,7 @@ Public Class AcScriptObjects_DimensionOverwrite
             ret = True
         Catch ex As Exception
             If t IsNot Nothing Then
-                CType(t, IDisposable).Dispose()
+                t.Dispose()
             End If
             If docLock IsNot Nothing Then
                 docLock.Dispose()
@@ -755,14 +755,14 @@ Public Class AcScriptObjects_ElementsOnLayer
                 ' Only the first element is captured. The loop exits on the next pass.
                 If szPic Is Nothing Then
                     szPic = CheckBase.TakeScreenshot(AcadDoc, el, Nothing, False)
-                    luhandle = Hex(el.Handle.Value).ToString
+                    luhandle = Hex(el.Handle.Value)
                 Else
                     Exit For
                 End If
             Next
 
             ' True only when the layer holds at least one element.
-            Dim writeCmplt As Boolean = If(elemL.Count > 0, True, False)
+            Dim writeCmplt As Boolean = elemL.Count > 0
             WriteDoc.WriteElement(Me, oDataSet, writeCmplt, szPic, luhandle)
 
             t.Dispose()
@@ -770,7 +770,7 @@ Public Class AcScriptObjects_ElementsOnLayer
             ret = True
         Catch ex As Exception
             If t IsNot Nothing Then
-                CType(t, IDisposable).Dispose()
+                t.Dispose()
             End If
             If docLock IsNot Nothing Then
                 docLock.Dispose()
