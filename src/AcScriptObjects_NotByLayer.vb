@@ -14,7 +14,7 @@ Imports TORTERIO.TORTERIOAcadConn
 
 
 ''' <summary>
-''' Reports, for each key returned by CheckBase.GetElemenstsNotByLayer, how many model-space
+''' Reports, for each key returned by CheckBase.GetElementsNotByLayer, how many model-space
 ''' entities it lists, plus one screenshot and handle.
 ''' </summary>
 <System.Serializable()> Public Class AcScriptObjects_NotByLayer
@@ -74,7 +74,7 @@ Imports TORTERIO.TORTERIOAcadConn
 
             Dim dic As Dictionary(Of String, List(Of Entity))
 
-            dic = CheckBase.GetElemenstsNotByLayer(tr, MSpc)
+            dic = CheckBase.GetElementsNotByLayer(tr, MSpc)
 
             '...resultate schreiben
             Dim ds As New DataSet

@@ -81,7 +81,7 @@ Public Class CheckBase
     ''' The entities whose colour, linetype or lineweight is not ByLayer, one key each; every
     ''' key is present, with an empty list when nothing was found.
     ''' </summary>
-    Public Shared Function GetElemenstsNotByLayer(tr As Transaction, btr As BlockTableRecord) As Dictionary(Of String, List(Of Entity))
+    Public Shared Function GetElementsNotByLayer(tr As Transaction, btr As BlockTableRecord) As Dictionary(Of String, List(Of Entity))
         Dim all As List(Of Entity) = GetElements(Of Entity)(tr, btr, Nothing, False)
         Dim ret As New Dictionary(Of String, List(Of Entity))
         ret.Add("Farbe", all.Where(Function(e) e.ColorIndex <> 256).ToList)
