@@ -72,8 +72,8 @@ Imports TORTERIO.TORTERIOAcadConn
 
             Dim listMtexte = CheckBase.GetElements(Of MText)(tr, MSpc, Nothing, False)
             Dim listMtexteEmpty As New List(Of MText)
-            Dim imageMtext As Drawing.Bitmap = Nothing
-            Dim handelStringMtext As String = Nothing
+            Dim bmp As Drawing.Bitmap = Nothing
+            Dim strHandle As String = Nothing
             For Each tm As MText In listMtexte
                 ' IsNot String.Empty compares references, so the = "" test is what catches an
                 ' empty string that is a different instance. Nothing also equals "" in VB.
@@ -82,10 +82,10 @@ Imports TORTERIO.TORTERIOAcadConn
                     listMtexteEmpty.Add(tm)
                     ' Only the first empty text gives the screenshot and handle. MText is
                     ' scanned first, so it wins over DBText.
-                    If imageMtext Is Nothing Then
-                        imageMtext = CheckBase.TakeScreenshot(AcadDoc, tm, Nothing, False)
+                    If bmp Is Nothing Then
+                        bmp = CheckBase.TakeScreenshot(AcadDoc, tm, Nothing, False)
                         ' Handle shown in hex, e.g. handle value 255 gives "FF".
-                        handelStringMtext = Hex(tm.Handle.Value)
+                        strHandle = Hex(tm.Handle.Value)
                     End If
                 End If
             Next
@@ -95,9 +95,9 @@ Imports TORTERIO.TORTERIOAcadConn
             For Each tm As DBText In listText
                 If tm IsNot Nothing AndAlso (Not (tm.TextString IsNot Nothing AndAlso tm.TextString IsNot String.Empty) OrElse tm.TextString = "") Then
                     listTextEmpty.Add(tm)
-                    If imageMtext Is Nothing Then
-                        imageMtext = CheckBase.TakeScreenshot(AcadDoc, tm, Nothing, False)
-                        handelStringMtext = Hex(tm.Handle.Value)
+                    If bmp Is Nothing Then
+                        bmp = CheckBase.TakeScreenshot(AcadDoc, tm, Nothing, False)
+                        strHandle = Hex(tm.Handle.Value)
                     End If
                 End If
             Next
@@ -117,7 +117,7 @@ Imports TORTERIO.TORTERIOAcadConn
             dr("Anzahl") = listTextEmpty.Count + listMtexteEmpty.Count
             dt.Rows.Add(dr)
             Dim bMessageState As Boolean = listTextEmpty.Count > 0 OrElse listMtexteEmpty.Count > 0
-            WriteDoc.WriteElement(Me, ds, bMessageState, imageMtext, handelStringMtext)
+            WriteDoc.WriteElement(Me, ds, bMessageState, bmp, strHandle)
 
             ' Disposing without Commit aborts the transaction, so model space, though opened
             ' for write, is left unchanged. The transaction ends before the lock is released.

@@ -93,21 +93,19 @@ Public Class AcScriptObjects_BlockCheck
             docLock = AcadDoc.LockDocument() 'Für Datenänderung benötigt
             t = AcadDoc.Database.TransactionManager.StartTransaction()
             'Hole ModelSpace
-            Dim msPS As Autodesk.AutoCAD.DatabaseServices.BlockTableRecord = TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(t, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
-            Dim br As List(Of Autodesk.AutoCAD.DatabaseServices.BlockReference) = CheckBase.GetBlkFromLayer(t, msPS, pBlockLayer)
-            Dim poly5 As List(Of Autodesk.AutoCAD.DatabaseServices.Polyline) = CheckBase.GetPolyFromLayer(t, msPS, pPolyLayer)
+            Dim MSpc As Autodesk.AutoCAD.DatabaseServices.BlockTableRecord = TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(t, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
+            Dim br As List(Of Autodesk.AutoCAD.DatabaseServices.BlockReference) = CheckBase.GetBlkFromLayer(t, MSpc, pBlockLayer)
+            Dim listPoly As List(Of Autodesk.AutoCAD.DatabaseServices.Polyline) = CheckBase.GetPolyFromLayer(t, MSpc, pPolyLayer)
             ' Hatches are read from the polyline layer, not the block layer.
-            Dim schraff5 As List(Of Autodesk.AutoCAD.DatabaseServices.Hatch) = CheckBase.GetHatchFromLayer(t, msPS, pPolyLayer)
-            Dim polyungeschl5 As New List(Of Autodesk.AutoCAD.DatabaseServices.Polyline)
-            For Each poly As Autodesk.AutoCAD.DatabaseServices.Polyline In poly5
+            Dim listSchraff As List(Of Autodesk.AutoCAD.DatabaseServices.Hatch) = CheckBase.GetHatchFromLayer(t, MSpc, pPolyLayer)
+            Dim listPolyUngeschl As New List(Of Autodesk.AutoCAD.DatabaseServices.Polyline)
+            For Each poly As Autodesk.AutoCAD.DatabaseServices.Polyline In listPoly
                 ' Only the Closed flag counts. A polyline whose first and last vertices meet but
                 ' is not flagged closed is reported as open.
                 If poly.Closed = False Then
-                    polyungeschl5.Add(poly)
+                    listPolyUngeschl.Add(poly)
                 End If
             Next
-            Dim szPic As Bitmap = Nothing
-            Dim luhandle As String = Nothing
 
             'WRITE DOC-ENTRIES
             Dim oDataSet As New Data.DataSet()
@@ -121,19 +119,19 @@ Public Class AcScriptObjects_BlockCheck
             Dim dRow_overview As DataRow = overview.NewRow()
             dRow_overview("Typ") = "Polylinie"
             dRow_overview("Layer") = pPolyLayer
-            dRow_overview("Anzahl") = poly5.Count
+            dRow_overview("Anzahl") = listPoly.Count
             overview.Rows.Add(dRow_overview)
 
             dRow_overview = overview.NewRow()
             dRow_overview("Typ") = "Schraffur"
             dRow_overview("Layer") = pPolyLayer
-            dRow_overview("Anzahl") = schraff5.Count
+            dRow_overview("Anzahl") = listSchraff.Count
             overview.Rows.Add(dRow_overview)
 
             dRow_overview = overview.NewRow()
             dRow_overview("Typ") = "nicht geschl. Polylinie"
             dRow_overview("Layer") = pPolyLayer
-            dRow_overview("Anzahl") = polyungeschl5.Count
+            dRow_overview("Anzahl") = listPolyUngeschl.Count
             overview.Rows.Add(dRow_overview)
 
             dRow_overview = overview.NewRow()
@@ -143,9 +141,9 @@ Public Class AcScriptObjects_BlockCheck
             overview.Rows.Add(dRow_overview)
 
             ' True when any block or polyline was found. The hatch count does not affect it.
-            Dim writeCmplt As Boolean = br.Count > 0 OrElse poly5.Count > 0 OrElse polyungeschl5.Count > 0
+            Dim writeCmplt As Boolean = br.Count > 0 OrElse listPoly.Count > 0 OrElse listPolyUngeschl.Count > 0
 
-            WriteDoc.WriteElement(Me, oDataSet, writeCmplt, szPic, luhandle)
+            WriteDoc.WriteElement(Me, oDataSet, writeCmplt, Nothing, Nothing)
 
             ' The transaction ends before the lock is released. It is disposed without Commit, so
             ' AutoCAD aborts it and nothing read here changes the drawing.
@@ -215,7 +213,7 @@ Public Class AcScriptObjects_DefaultInfo
             AcadDoc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
             docLock = AcadDoc.LockDocument() 'Für Datenänderung benötigt
             t = AcadDoc.Database.TransactionManager.StartTransaction()
-            Dim msPS As Autodesk.AutoCAD.DatabaseServices.BlockTableRecord = TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(t, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
+            Dim MSpc As Autodesk.AutoCAD.DatabaseServices.BlockTableRecord = TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(t, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
 
             ' Document.Name is the full drawing path, so the file details below come from the file
             ' on disk.
@@ -256,11 +254,9 @@ Public Class AcScriptObjects_DefaultInfo
             dRow_overview("Attribute") = oFIAttrib
             overview.Rows.Add(dRow_overview)
 
-            Dim szPic As Bitmap = Nothing
-            Dim luhandle As String = Nothing
             ' Always True, since the file details are always present.
             Dim writeCmplt As Boolean = True
-            WriteDoc.WriteElement(Me, oDataSet, writeCmplt, szPic, luhandle)
+            WriteDoc.WriteElement(Me, oDataSet, writeCmplt, Nothing, Nothing)
 
             t.Dispose()
             docLock.Dispose()
@@ -612,24 +608,24 @@ Public Class AcScriptObjects_DimensionOverwrite
             AcadDoc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
             docLock = AcadDoc.LockDocument() 'Für Datenänderung benötigt
             t = AcadDoc.Database.TransactionManager.StartTransaction()
-            Dim msPS As Autodesk.AutoCAD.DatabaseServices.BlockTableRecord = TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(t, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
+            Dim MSpc As Autodesk.AutoCAD.DatabaseServices.BlockTableRecord = TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(t, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
 
             ' Gathers the dimensions from the model space record fetched above.
-            Dim dimsAll As List(Of Autodesk.AutoCAD.DatabaseServices.Dimension) = CheckBase.GetElements(Of Autodesk.AutoCAD.DatabaseServices.Dimension)(t, msPS, Nothing, False)
-            Dim did As New List(Of Autodesk.AutoCAD.DatabaseServices.Dimension)
-            Dim szPic As Bitmap = Nothing
-            Dim luhandle As String = Nothing
+            Dim dimsAll As List(Of Autodesk.AutoCAD.DatabaseServices.Dimension) = CheckBase.GetElements(Of Autodesk.AutoCAD.DatabaseServices.Dimension)(t, MSpc, Nothing, False)
+            Dim dimsOverwritten As New List(Of Autodesk.AutoCAD.DatabaseServices.Dimension)
+            Dim bmp As Bitmap = Nothing
+            Dim strHandle As String = Nothing
             For Each d As Autodesk.AutoCAD.DatabaseServices.Dimension In dimsAll
                 ' DimensionText is empty when the dimension shows its measured value. Any other
                 ' text counts as overwritten here, including text that still contains the "<>"
                 ' measured-value marker.
                 If d.DimensionText <> "" Then
-                    did.Add(d)
+                    dimsOverwritten.Add(d)
                     ' Only the first overwritten dimension gets a screenshot. Its handle is kept
                     ' as hex text, e.g. handle value 675 becomes "2A3".
-                    If szPic Is Nothing Then
-                        szPic = CheckBase.TakeScreenshot(AcadDoc, d, Nothing, False)
-                        luhandle = Hex(d.Handle.Value)
+                    If bmp Is Nothing Then
+                        bmp = CheckBase.TakeScreenshot(AcadDoc, d, Nothing, False)
+                        strHandle = Hex(d.Handle.Value)
                     End If
                 End If
             Next
@@ -642,14 +638,14 @@ Public Class AcScriptObjects_DimensionOverwrite
             'COLUMNS
             overview.Columns.Add("Anzahl", GetType(String))
             Dim dRow_overview As DataRow = overview.NewRow()
-            dRow_overview("Anzahl") = did.Count
+            dRow_overview("Anzahl") = dimsOverwritten.Count
             overview.Rows.Add(dRow_overview)
 
 
             ' Passed to WriteElement as True only when at least one overwritten dimension was
             ' found.
-            Dim writeCmplt As Boolean = did.Count > 0
-            WriteDoc.WriteElement(Me, oDataSet, writeCmplt, szPic, luhandle)
+            Dim writeCmplt As Boolean = dimsOverwritten.Count > 0
+            WriteDoc.WriteElement(Me, oDataSet, writeCmplt, bmp, strHandle)
 
             t.Dispose()
             docLock.Dispose()
@@ -731,11 +727,11 @@ Public Class AcScriptObjects_ElementsOnLayer
             docLock = AcadDoc.LockDocument() 'Für Datenänderung benötigt
             t = AcadDoc.Database.TransactionManager.StartTransaction()
             'Hole ModelSpace
-            Dim msPS As Autodesk.AutoCAD.DatabaseServices.BlockTableRecord = TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(t, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
-            Dim szPic As Bitmap = Nothing
-            Dim luhandle As String = Nothing
+            Dim MSpc As Autodesk.AutoCAD.DatabaseServices.BlockTableRecord = TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(t, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
+            Dim bmp As Bitmap = Nothing
+            Dim strHandle As String = Nothing
             ' Collects the entities on the layer from the model space record fetched above.
-            Dim elemL As List(Of Autodesk.AutoCAD.DatabaseServices.Entity) = CheckBase.GetElementsFromLayer(t, msPS, pLayerName)
+            Dim elemL As List(Of Autodesk.AutoCAD.DatabaseServices.Entity) = CheckBase.GetElementsFromLayer(t, MSpc, pLayerName)
 
             'WRITE DOC-ENTRIES
             Dim oDataSet As New Data.DataSet()
@@ -753,9 +749,9 @@ Public Class AcScriptObjects_ElementsOnLayer
             'NUR EINEN BILDSCREENSHOT EINES ELEMENTS MACHEN
             For Each el As Autodesk.AutoCAD.DatabaseServices.Entity In elemL
                 ' Only the first element is captured. The loop exits on the next pass.
-                If szPic Is Nothing Then
-                    szPic = CheckBase.TakeScreenshot(AcadDoc, el, Nothing, False)
-                    luhandle = Hex(el.Handle.Value)
+                If bmp Is Nothing Then
+                    bmp = CheckBase.TakeScreenshot(AcadDoc, el, Nothing, False)
+                    strHandle = Hex(el.Handle.Value)
                 Else
                     Exit For
                 End If
@@ -763,7 +759,7 @@ Public Class AcScriptObjects_ElementsOnLayer
 
             ' True only when the layer holds at least one element.
             Dim writeCmplt As Boolean = elemL.Count > 0
-            WriteDoc.WriteElement(Me, oDataSet, writeCmplt, szPic, luhandle)
+            WriteDoc.WriteElement(Me, oDataSet, writeCmplt, bmp, strHandle)
 
             t.Dispose()
             docLock.Dispose()
