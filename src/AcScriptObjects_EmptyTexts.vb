@@ -75,10 +75,8 @@ Imports TORTERIO.TORTERIOAcadConn
             Dim bmp As Drawing.Bitmap = Nothing
             Dim strHandle As String = Nothing
             For Each tm As MText In listMtexte
-                ' IsNot String.Empty compares references, so the = "" test is what catches an
-                ' empty string that is a different instance. Nothing also equals "" in VB.
                 ' Text made only of spaces is not counted.
-                If tm IsNot Nothing AndAlso (Not (tm.Text IsNot Nothing AndAlso tm.Text IsNot String.Empty) OrElse tm.Text = "") Then
+                If tm IsNot Nothing AndAlso String.IsNullOrEmpty(tm.Text) Then
                     listMtexteEmpty.Add(tm)
                     ' Only the first empty text gives the screenshot and handle. MText is
                     ' scanned first, so it wins over DBText.
@@ -93,7 +91,7 @@ Imports TORTERIO.TORTERIOAcadConn
             Dim listText = CheckBase.GetElements(Of DBText)(tr, MSpc, Nothing, False)
             Dim listTextEmpty As New List(Of DBText)
             For Each tm As DBText In listText
-                If tm IsNot Nothing AndAlso (Not (tm.TextString IsNot Nothing AndAlso tm.TextString IsNot String.Empty) OrElse tm.TextString = "") Then
+                If tm IsNot Nothing AndAlso String.IsNullOrEmpty(tm.TextString) Then
                     listTextEmpty.Add(tm)
                     If bmp Is Nothing Then
                         bmp = CheckBase.TakeScreenshot(AcadDoc, tm, Nothing, False)

@@ -72,13 +72,8 @@ Imports TORTERIO.TORTERIOAcadConn
             Dim listSplines = CheckBase.GetElements(Of Spline)(tr, MSpc, Nothing, False)
 
 
-            ' Both branches post the same message, so an empty result shows as "Splines in
-            ' DWG: 0".
-            If listSplines.Count > 0 Then
-                TORTERIOTools.TORTERIOMessaging.MessageAdd2("Splines in DWG: " & listSplines.Count, Me.AcScriptItemName, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Information, True, Nothing)
-            Else
-                TORTERIOTools.TORTERIOMessaging.MessageAdd2("Splines in DWG: " & listSplines.Count, Me.AcScriptItemName, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Information, True, Nothing)
-            End If
+            ' An empty result shows as "Splines in DWG: 0".
+            TORTERIOTools.TORTERIOMessaging.MessageAdd2("Splines in DWG: " & listSplines.Count, Me.AcScriptItemName, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Information, True, Nothing)
             ' Disposing without Commit aborts the transaction, then the lock is released.
             tr.Dispose()
             docLock.Dispose()
